@@ -1,0 +1,6 @@
+''' <summary>
+''' Name must match x:Class in the XAML so both halves form one class.
+''' </summary>
+Public Class frmAccuracyAssessment
+
+    End Class
