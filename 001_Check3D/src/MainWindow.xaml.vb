@@ -42,6 +42,8 @@ Partial Public Class MainWindow
         mySplashScreen.ShowDialog()
 
         'Initialise the library controls
+        DigitisationLeft.CameraSide = clsAnalysisInfo.CAMERA_SIDE.Left
+        DigitisationRight.CameraSide = clsAnalysisInfo.CAMERA_SIDE.Right
         AnalysisInfo.PopulateMe()
         Me.CalibrationLibrary.PopulateMe()
         Me.MarkerConfigLibrary.PopulateMe()
@@ -52,6 +54,7 @@ Partial Public Class MainWindow
 
         Me.chkAutoAdvanceMarker.IsChecked = clsSettings.mySettings.IsAdvanceMarker
         Me.chkShowMarkerName.IsChecked = clsSettings.mySettings.IsShowMarkers
+        Me.chkIncludeUVdata.IsChecked = clsSettings.mySettings.IsIncludeUVdata
         ' From here on, changes to the menu checks count as user input.
         IsCodeGeneratedEvent = False
 

@@ -81,6 +81,30 @@ Public Class clsAccuracyCheckerboard
 
     End Sub
 
+    ''' <summary>
+    ''' For each left/right photo pair, keeps per side the four outer inner-grid corners in order
+    ''' around the square: first corner, end of the first row, last corner, start of the last row.
+    ''' A photo without a board leaves its slot Nothing. ImageSize is taken from the photos.
+    ''' </summary>
+    Public Sub RunExtractionProcess()
+        Dim files() As List(Of String) = {filesLeft, filesRight}
+        ' n inner corners per row, stored row by row.
+        Dim n As Integer = SquareCount - 1
+
+        For side As Integer = 0 To 1
+            ExtractedCornersForEachImage(side) = New EXTRACTED_CORNERS(files(side).Count)
+            For imageIndex As Integer = 0 To files(side).Count - 1
+                Dim bmp = Check3Dcore.clsImageUtilities.LoadPhoto(files(side)(imageIndex))
+                ImageSize = New Size(bmp.Width, bmp.Height)
+                Dim corners As List(Of Point) = Check3Dcore.clsCameraCalibrationParameters.ExtractCorners(bmp, imageIndex, SquareCount)
+                bmp.Dispose()
+                If corners IsNot Nothing Then
+                    ExtractedCornersForEachImage(side).ExtractedCorners(imageIndex) = New List(Of Point) From {corners(0), corners(n - 1), corners(n * n - 1), corners(n * (n - 1))}
+                End If
+            Next
+        Next
+    End Sub
+
     Public ReadOnly Property IndexCombinations As List(Of IndexCombination)
         Get
             ' Uses the same unit as SquareSize. For example, SquareCount 10 and SquareSize 0.025

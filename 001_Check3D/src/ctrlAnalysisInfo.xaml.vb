@@ -13,6 +13,8 @@ Public Class ctrlAnalysisInfo
     Private IsCodeGeneratedEvent As Boolean = True
 
     Public Sub PopulateMe()
+        LeftCamera.CameraSide = clsAnalysisInfo.CAMERA_SIDE.Left
+        RightCamera.CameraSide = clsAnalysisInfo.CAMERA_SIDE.Right
         LeftCamera.InitialiseCINEreader()
         RightCamera.InitialiseCINEreader()
 

@@ -36,7 +36,7 @@ Partial Public Class ctrlPointViewer
         End Set
     End Property
 
-    Public WriteOnly Property CurrentImage(ctrlSize As Size) As BitmapSource
+    Default Public WriteOnly Property CurrentImage(ctrlSize As Size) As BitmapSource
         Set(value As BitmapSource)
             ' The scale is fitted only while it is still 0, using the smaller ratio. With an
             ' 800x600 area and a 1600x1000 frame, the ratios are 0.5 and 0.6, so the scale is 0.5.

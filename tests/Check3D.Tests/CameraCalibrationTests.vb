@@ -1,0 +1,78 @@
+Imports Check3Dcore
+
+Public Class CameraCalibrationTests
+    Implements IDisposable
+
+    Private ReadOnly folder As String = TempFolder()
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(folder, True)
+    End Sub
+
+    <Fact>
+    Public Sub CalibrationFindsTheKnownCameraAndLeavesOutAPhotoWithoutBoard()
+        Dim camera As New PinholeCamera With {.fx = 820, .fy = 820, .cx = 330, .cy = 235}
+        Dim angles(,) As Double = {{0, 0, 0}, {40, 0, 0}, {0, 0, 0}, {-40, 0, 10}, {0, 40, 0}, {0, -40, -10}, {30, 30, 5}, {-30, -30, 0}}
+        Dim files As New List(Of String)
+        For i As Integer = 0 To angles.GetLength(0) - 1
+            Dim pose = BoardPose(angles(i, 0), angles(i, 1), angles(i, 2), 600, 8, 30)
+            files.Add(Path.Combine(folder, "img" & i & ".bmp"))
+            ' Photo 2 shows no board.
+            Dim photo = If(i = 2, PinholeCamera.ToBitmap(New Byte(640 * 480 * 3 - 1) {}, 640, 480), camera.DrawBoard(pose(0), pose(1), 8, 30))
+            photo.Save(files(i), Imaging.ImageFormat.Bmp)
+        Next
+
+        Dim cal As New clsCameraCalibrationParameters(30, 8)
+        Dim results = cal.RunInitialCalibrationWithFilelist(files, False, False, False, 0, Nothing)
+
+        Assert.Equal(files.Count, results.Count)
+        Assert.False(results(2).IsCornersFound)
+        Assert.True(results.Where(Function(r, i) i <> 2).All(Function(r) r.IsCornersFound AndAlso Not r.IsExcluded))
+        Assert.Equal(7, cal.NumberOfImagesWhereCornersFound)
+        Assert.InRange(cal.fc.X, 818, 822)
+        Assert.InRange(cal.fc.Y, 818, 822)
+        Assert.InRange(cal.cc.X, 328, 332)
+        Assert.InRange(cal.cc.Y, 233, 237)
+        Assert.InRange(cal.projError, 0, 0.2)
+
+        ' The photo list that the form passes keeps the photo without a board excluded.
+        Dim refined = cal.RefineCalibration(False, False, False, New List(Of Integer) From {0, 2})
+        Assert.True(refined(0).IsExcluded)
+        Assert.Null(refined(0).ProjError)
+        Assert.False(refined(1).IsExcluded)
+        Assert.InRange(cal.fc.X, 818, 822)
+    End Sub
+
+    <Fact>
+    Public Sub SavedCalibrationLoadsWithTheSameParameters()
+        Dim cal = New PinholeCamera().KnownCalibration(30, 8)
+        cal.kc(0) = -0.2F
+        cal.IntrinsicParams.DistortionCoeffs.Data(0, 0) = -0.2
+        Dim file = Path.Combine(folder, "calib.xml")
+        Assert.True(cal.SaveXML(file, True))
+
+        Dim loaded = clsCameraCalibrationParameters.LoadXML(file)
+        Assert.Equal(cal.fc, loaded.fc)
+        Assert.Equal(cal.cc, loaded.cc)
+        Assert.Equal(cal.kc, loaded.kc)
+        Assert.Equal(cal.IntrinsicParams.IntrinsicMatrix.Data, loaded.IntrinsicParams.IntrinsicMatrix.Data)
+        Dim points() As PointF = {New PointF(10, 20), New PointF(600, 450)}
+        Assert.Equal(cal.UnDistortPoints(points), loaded.UnDistortPoints(points))
+        Assert.NotEqual(points(0), loaded.UnDistortPoints(points)(0))
+    End Sub
+
+    <Fact>
+    Public Sub RadialDistortionIsZeroAtThePrincipalPointAndGrowsTowardsTheCorners()
+        Dim intrinsics = New PinholeCamera().KnownCalibration(30, 8).IntrinsicParams
+        intrinsics.DistortionCoeffs.Data(0, 0) = -0.3
+        Dim lens As New clsLensDistortions(intrinsics)
+
+        Dim atCentre = lens.CalculateDistortion(New System.Windows.Point(320, 240), True, True)
+        Dim halfway = lens.CalculateDistortion(New System.Windows.Point(480, 360), True, True)
+        Dim atCorner = lens.CalculateDistortion(New System.Windows.Point(635, 475), True, True)
+        Assert.InRange(atCentre, 0, 0.01)
+        Assert.True(halfway > 1)
+        Assert.True(atCorner > halfway)
+    End Sub
+
+End Class
