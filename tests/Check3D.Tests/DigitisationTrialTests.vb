@@ -1,6 +1,4 @@
-Imports System.IO
 Imports System.Windows
-Imports Xunit
 
 Public Class DigitisationTrialTests
 
@@ -17,8 +15,7 @@ Public Class DigitisationTrialTests
         Knee.markerType = clsMarkerConfig.MARKER_TYPE.circle
         Template.UpdateMarker(Knee)
 
-        Dim Folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-        Directory.CreateDirectory(Folder)
+        Dim Folder As String = TempFolder()
         Try
             Dim TrialResultsFilename As String = Path.Combine(Folder, "data.dig")
             Dim Trial = clsDigitisationSingleTrial.LoadXML(TrialResultsFilename)

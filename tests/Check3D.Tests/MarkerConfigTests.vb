@@ -1,6 +1,3 @@
-Imports System.IO
-Imports Xunit
-
 Public Class MarkerConfigTests
 
     ''' <summary>
