@@ -82,7 +82,7 @@ Public Class clsDigitisationSingleTrial
     End Sub
 
     Public Function IsPointAtFrameAndMarkerID(ByVal Frame As Integer, ByVal MarkerID As Integer) As Boolean
-        Return DigitisedPoints.Exists(Function(p) p.Frame = Frame AndAlso p.MarkerID = MarkerID)
+        Return GetDigitisedPoint(Frame, MarkerID).HasValue
     End Function
 
     ''' <summary>
