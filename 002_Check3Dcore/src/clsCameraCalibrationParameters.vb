@@ -746,76 +746,42 @@ Partial Public Class clsCameraCalibrationParameters
     End Function
 
     ''' <summary>
-    ''' Check the order of points on the chessboard to ensure that the first point is the origin and its polarity
-    ''' based on the board pattern.  
+    ''' Check the order of points on the chessboard so that the first point is the grid's upper-left corner in
+    ''' the image and the points run along rows, left to right, then top to bottom.
     ''' </summary>
     ''' <param name="_points">List of points</param>
     ''' <param name="PtCount">Number of points</param>
     ''' <param name="SquareCount">Size of chessboard</param>
-    ''' <returns>Reordered points with point 0 and 1 being adjacent or lowest index points</returns>
+    ''' <returns>Reordered points, whichever of the grid's eight orders they came in</returns>
     ''' <remarks></remarks>
     Public Shared Function CheckPointOrder(ByVal _points As System.Drawing.PointF(), ByVal PtCount As Integer, ByVal SquareCount As Integer) As System.Drawing.PointF()
         Dim newpoints() As System.Drawing.PointF
         ' Working on a clone leaves the caller's array unchanged.
         newpoints = DirectCast(_points.Clone, System.Drawing.PointF())
-        Dim dtheta As Single
-        Dim finalPts As New List(Of System.Drawing.PointF)
-        Dim tempDist As New List(Of Single)
-        finalPts.Add(_points(0))
-        ' Index PtCount - SquareCount + 1 is the first corner of the last row. Example:
-        ' SquareCount 8 gives a 7 x 7 grid of 49 corners, so index 42.
-        finalPts.Add(_points(PtCount - SquareCount + 1))
-        dtheta = 0
-        Dim minIndex, maxIndex As Integer
-        Dim dxpix, dypix As Single
-        If finalPts(0).Y > finalPts(1).Y Then
-            minIndex = 1
-            maxIndex = 0
-        Else
-            minIndex = 0
-            maxIndex = 1
+        ' Only square grids are handled, since SquareCount serves both sides. Example: SquareCount 8
+        ' gives a 7 x 7 grid of 49 corners, whose four grid corners are indices 0, 6, 42 and 48.
+        Dim n As Integer = SquareCount - 1
+        Dim gridCorners() As Integer = {0, n - 1, PtCount - n, PtCount - 1}
+        ' The upper-left grid corner in the image is the one with the smallest X + Y.
+        Dim start As Integer = gridCorners.OrderBy(Function(k) _points(k).X + _points(k).Y).First
+        ' Index steps from that corner along its row and along its column in the detector's order.
+        Dim alongRow As Integer = If(start Mod n = 0, 1, -1)
+        Dim alongColumn As Integer = If(start < n, n, -n)
+        ' The first row ends at whichever of the two neighbouring grid corners is the upper-right one
+        ' (the larger X - Y).
+        Dim rowEnd = _points(start + (n - 1) * alongRow)
+        Dim columnEnd = _points(start + (n - 1) * alongColumn)
+        If columnEnd.X - columnEnd.Y > rowEnd.X - rowEnd.Y Then
+            Dim swap As Integer = alongRow
+            alongRow = alongColumn
+            alongColumn = swap
         End If
-        Try
-            dypix = finalPts(minIndex).Y - finalPts(maxIndex).Y
-            dxpix = finalPts(maxIndex).X - finalPts(minIndex).X
-            ' Angle in degrees between the line joining those two corners and the image vertical.
-            dtheta = Math.Atan(dxpix / dypix)
-            dtheta = 180 * dtheta / Math.PI
-        Catch w As Exception
-
-        End Try
-
-
-        For i As Integer = 0 To 1
-            ' Distance from the image origin at the top-left pixel.
-            tempDist.Add(Math.Sqrt(finalPts(i).X ^ 2 + finalPts(i).Y ^ 2))
-        Next
-
-        ' Detector order is kept when the first corner is the one nearer the origin, or when the
-        ' first column lies within 45 degrees of vertical.
-        If tempDist.IndexOf(tempDist.Min) = 0 OrElse Math.Abs(dtheta) < 45 Then
-            Return newpoints
-        End If
-
-        If tempDist.IndexOf(tempDist.Min) = 1 Then
-
-            Dim n As Integer = -1
-            Dim newIndex As Integer
-            ' Rewrites the grid rotated by 90 degrees: output row i takes source column i - 1,
-            ' read from the last row upwards. Example, 7 x 7 grid: outputs 0, 1, 2 take sources
-            ' 42, 35, 28. Only square grids are handled, since SquareCount serves both sides.
-            For i As Integer = 1 To SquareCount - 1
-                For j As Integer = 1 To SquareCount - 1
-                    n += 1
-                    newIndex = i - 1 + (SquareCount - 1) * (SquareCount - j - 1)
-                    newpoints(n) = _points(newIndex)
-                Next
+        For i As Integer = 0 To n - 1
+            For j As Integer = 0 To n - 1
+                newpoints(i * n + j) = _points(start + i * alongColumn + j * alongRow)
             Next
-            Return newpoints
-        End If
-        MsgBox("Please report error code -0009")
-        Return Nothing
-
+        Next
+        Return newpoints
     End Function
 
     ''' <summary>

@@ -44,6 +44,33 @@ Public Class CameraCalibrationTests
     End Sub
 
     <Fact>
+    Public Sub CheckPointOrderGivesRowsFromTheUpperLeftCornerWhateverTheGridOrder()
+        ' A 7 x 7 grid turned by 10 degrees, in rows from its upper-left corner in the image.
+        Dim a As Double = 10 * Math.PI / 180
+        Dim grid(48) As PointF
+        For r As Integer = 0 To 6
+            For c As Integer = 0 To 6
+                grid(r * 7 + c) = New PointF(200 + 20 * c * Math.Cos(a) - 20 * r * Math.Sin(a), 100 + 20 * c * Math.Sin(a) + 20 * r * Math.Cos(a))
+            Next
+        Next
+        ' The eight orders: start at any corner, along rows or along columns.
+        For Each byColumns In {False, True}
+            For Each flipRows In {False, True}
+                For Each flipColumns In {False, True}
+                    Dim given(48) As PointF
+                    For r As Integer = 0 To 6
+                        For c As Integer = 0 To 6
+                            Dim gr = If(flipRows, 6 - r, r), gc = If(flipColumns, 6 - c, c)
+                            given(r * 7 + c) = If(byColumns, grid(gc * 7 + gr), grid(gr * 7 + gc))
+                        Next
+                    Next
+                    Assert.Equal(grid, clsCameraCalibrationParameters.CheckPointOrder(given, 49, 8))
+                Next
+            Next
+        Next
+    End Sub
+
+    <Fact>
     Public Sub SavedCalibrationLoadsWithTheSameParameters()
         Dim cal = New PinholeCamera().KnownCalibration(30, 8)
         cal.kc(0) = -0.2F
