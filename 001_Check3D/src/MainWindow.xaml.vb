@@ -189,7 +189,7 @@ Partial Public Class MainWindow
         If CalibrationID = "" Then
             ' A trial with no calibration ID takes the library's current one.
             CurrentTrials(Camera).CameraCalibrationUniqueID = CalibrationLibrary.CameraCalibrationUniqueID
-        ElseIf clsMarkerConfig.IsMarkerTemplateOnMachine(MarkerConfigID) Then
+        ElseIf IO.File.Exists(IO.Path.Combine(CalibrationFolder, CalibrationID & ".ck3d")) Then
             CalibrationLibrary.CameraCalibrationUniqueID = CalibrationID
         Else
             MsgBox("Calibration file is not installed on this machine.  You will not be to reconstruct the 3D coordinates using the same calibration file as specified previously.", MsgBoxStyle.OkOnly, "Warning")
@@ -216,6 +216,8 @@ Partial Public Class MainWindow
             MsgBox("Please select marker template before continuing", MsgBoxStyle.OkOnly, "Error")
             Exit Sub
         End If
+        ' A side with no trial chosen yet has nowhere to keep the point.
+        If CurrentTrials(CameraSide) Is Nothing Then Exit Sub
 
         CurrentTrials(CameraSide).AddDigitisationPoint(AnalysisInfo.CurrentFrame, ptPixels, MarkerConfigLibrary.CurrentMarkerID)
         Me.DigitisationPanels(CameraSide).Annotations = CurrentTrials(CameraSide).GetcolAnnotations(AnalysisInfo.CurrentFrame, MarkerConfigLibrary.CurrentMarkerConfig)
@@ -328,9 +330,16 @@ Partial Public Class MainWindow
             Exit Sub
         End If
 
-        Dim files = System.IO.Directory.GetFiles("C:\Users\jdoe\Dropbox\Check3D_OpenSource\Images\Left", "*.bmp")
+        ' The user picks the folders of the left and right checkerboard images.
+        Dim folders(1) As String
+        For side As Integer = 0 To 1
+            Dim fbdFolder As New Forms.FolderBrowserDialog With {.Description = If(side = 0, "Left", "Right") & " checkerboard images"}
+            If fbdFolder.ShowDialog <> Forms.DialogResult.OK Then Exit Sub
+            folders(side) = fbdFolder.SelectedPath
+        Next
+        Dim files = System.IO.Directory.GetFiles(folders(0), "*.bmp")
         Dim lstL = files.ToList
-        files = System.IO.Directory.GetFiles("C:\Users\jdoe\Dropbox\Check3D_OpenSource\Images\Right", "*.bmp")
+        files = System.IO.Directory.GetFiles(folders(1), "*.bmp")
         Dim lstR = files.ToList
 
         ' Left and right images are paired by their position in the two lists, so unequal counts
@@ -341,7 +350,8 @@ Partial Public Class MainWindow
 
         Dim sd As New clsAccuracyCheckerboard(28.2, 5, CalibrationLibrary.CurrentCalibration, lstL, lstR)
         sd.RunExtractionProcess()
-        sd.Reconstruct("C:\df.csv")
+        Dim dlg As New Microsoft.Win32.SaveFileDialog With {.Title = "Save location", .Filter = "CSV files (*.csv)|*.csv"}
+        If dlg.ShowDialog() Then sd.Reconstruct(dlg.FileName)
 
 
     End Sub

@@ -141,32 +141,32 @@ Public Class clsAccuracyCheckerboard
         'get points in 3D
         'get the distance between points given for each image
         'write that to a file
-        Dim tw As StreamWriter = File.CreateText(outputFilename)
-        ' This timestamp line comes before the CSV header, so readers must skip it.
-        tw.WriteLine("Analysis created at " & Now.ToLongDateString & " " & Now.ToLongTimeString)
-        Dim str As String
-        str = "FrameIndex,X,Y,Z,X,Y,Z,Theoretical,Measured"
-        tw.WriteLine(str)
+        Using tw As StreamWriter = File.CreateText(outputFilename)
+            ' This timestamp line comes before the CSV header, so readers must skip it.
+            tw.WriteLine("Analysis created at " & Now.ToLongDateString & " " & Now.ToLongTimeString)
+            Dim str As String
+            str = "FrameIndex,X,Y,Z,X,Y,Z,Theoretical,Measured"
+            tw.WriteLine(str)
 
-        ' The frame count comes from slot 0; slot 1 must hold at least as many frames.
-        Dim countImages = ExtractedCornersForEachImage(0).ExtractedCorners.Count
+            ' The frame count comes from slot 0; slot 1 must hold at least as many frames.
+            Dim countImages = ExtractedCornersForEachImage(0).ExtractedCorners.Count
 
-        For imageIndex = 0 To countImages - 1
-            Dim coordinates As List(Of POINT_3D) = StereoCalib.Return3DCoords(ExtractedCornersForEachImage(0).ExtractedCorners(imageIndex), ExtractedCornersForEachImage(1).ExtractedCorners(imageIndex))
-            ' Frames with no reconstruction are skipped, so FrameIndex values can have gaps.
-            If Not coordinates Is Nothing AndAlso coordinates.Count > 0 Then
-                ' The bound 5 matches the six entries of IndexCombinations, and coordinates needs
-                ' at least four points.
-                For combinationIndex As Integer = 0 To 5
-                    Dim measured As Single = DistanceBetweenTwoPoints(coordinates(combinations(combinationIndex).ind0), coordinates(combinations(combinationIndex).ind1))
-                    ' Six empty fields fill the X,Y,Z columns, keeping nine fields to match the
-                    ' header.
-                    Dim stringToWrite As String = imageIndex & ",,,,,,," & combinations(combinationIndex).distance & "," & measured
-                    tw.WriteLine(stringToWrite)
-                Next combinationIndex
-            End If
-        Next imageIndex
-        tw.Close()
+            For imageIndex = 0 To countImages - 1
+                Dim coordinates As List(Of POINT_3D) = StereoCalib.Return3DCoords(ExtractedCornersForEachImage(0).ExtractedCorners(imageIndex), ExtractedCornersForEachImage(1).ExtractedCorners(imageIndex))
+                ' Frames with no reconstruction are skipped, so FrameIndex values can have gaps.
+                If Not coordinates Is Nothing AndAlso coordinates.Count > 0 Then
+                    ' The bound 5 matches the six entries of IndexCombinations, and coordinates needs
+                    ' at least four points.
+                    For combinationIndex As Integer = 0 To 5
+                        Dim measured As Single = DistanceBetweenTwoPoints(coordinates(combinations(combinationIndex).ind0), coordinates(combinations(combinationIndex).ind1))
+                        ' Six empty fields fill the X,Y,Z columns, keeping nine fields to match the
+                        ' header.
+                        Dim stringToWrite As String = imageIndex & ",,,,,,," & combinations(combinationIndex).distance & "," & measured
+                        tw.WriteLine(stringToWrite)
+                    Next combinationIndex
+                End If
+            Next imageIndex
+        End Using
     End Sub
 #End Region
 
@@ -184,9 +184,9 @@ Public Class clsAccuracyCheckerboard
     Public Function SaveXML(ByVal filename As String)
         'save
         Try
-            Dim s As FileStream = New FileStream(filename, FileMode.Create)
-            serialize.Serialize(s, Me)
-            s.Close()
+            Using s As FileStream = New FileStream(filename, FileMode.Create)
+                serialize.Serialize(s, Me)
+            End Using
             Return True
         Catch ex As Exception
             MsgBox(ex.Message)
@@ -201,9 +201,9 @@ Public Class clsAccuracyCheckerboard
         Dim checkerboard As New clsAccuracyCheckerboard
         'load from file
         Try
-            Dim s As FileStream = New FileStream(filename, FileMode.Open)
-            checkerboard = CType(serialize.Deserialize(s), clsAccuracyCheckerboard)
-            s.Close()
+            Using s As FileStream = New FileStream(filename, FileMode.Open, FileAccess.Read)
+                checkerboard = CType(serialize.Deserialize(s), clsAccuracyCheckerboard)
+            End Using
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try

@@ -53,9 +53,9 @@ Public Class clsCalibrationConfig
 
         Try
             ' FileMode.Create replaces any existing settings file.
-            Dim xmlFile As New IO.FileStream(Filename, IO.FileMode.Create)
-            serialize.Serialize(xmlFile, Me)
-            xmlFile.Close()
+            Using xmlFile As New IO.FileStream(Filename, IO.FileMode.Create)
+                serialize.Serialize(xmlFile, Me)
+            End Using
             Return True
 
         Catch ex As Exception
@@ -70,14 +70,14 @@ Public Class clsCalibrationConfig
         Dim settings As New clsCalibrationConfig
 
         Try
-            Dim xmlFile As New IO.FileStream(Filename, IO.FileMode.Open)
-            Dim readerSettings As New Xml.XmlReaderSettings
-            ' DTDs are rejected and no resolver is set, so the file cannot pull in external
-            ' entities or documents.
-            readerSettings.DtdProcessing = Xml.DtdProcessing.Prohibit
-            readerSettings.XmlResolver = Nothing
-            settings = CType(serialize.Deserialize(Xml.XmlReader.Create(xmlFile, readerSettings)), clsCalibrationConfig)
-            xmlFile.Close()
+            Using xmlFile As New IO.FileStream(Filename, IO.FileMode.Open, IO.FileAccess.Read)
+                Dim readerSettings As New Xml.XmlReaderSettings
+                ' DTDs are rejected and no resolver is set, so the file cannot pull in external
+                ' entities or documents.
+                readerSettings.DtdProcessing = Xml.DtdProcessing.Prohibit
+                readerSettings.XmlResolver = Nothing
+                settings = CType(serialize.Deserialize(Xml.XmlReader.Create(xmlFile, readerSettings)), clsCalibrationConfig)
+            End Using
         Catch ex As Exception
 
         End Try

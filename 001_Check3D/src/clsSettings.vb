@@ -21,12 +21,11 @@ Public Class clsSettings
     End Property
 
     Public Shared Function SaveXML()
-        Dim fstream As FileStream
         Try
             ' FileMode.Create overwrites any existing file.
-            fstream = New FileStream(Filename, FileMode.Create)
-            serialize.Serialize(fstream, mySettings)
-            fstream.Close()
+            Using fstream As New FileStream(Filename, FileMode.Create)
+                serialize.Serialize(fstream, mySettings)
+            End Using
 
 
             Return True
@@ -41,11 +40,10 @@ Public Class clsSettings
     ''' </summary>
     Public Shared Sub LoadXML()
         Dim rVal As New clsSettings
-        Dim fstream As FileStream
         Try
-            fstream = New FileStream(Filename, FileMode.Open)
-            mySettings = serialize.Deserialize(fstream)
-            fstream.Close()
+            Using fstream As New FileStream(Filename, FileMode.Open, FileAccess.Read)
+                mySettings = serialize.Deserialize(fstream)
+            End Using
 
 
         Catch ex As Exception

@@ -168,6 +168,8 @@ Public Class ctrlCameraFolder
     '----------------------------------------------------------------------------------------
     Private Sub txtLeftFolder_PreviewDrop(sender As Object, e As DragEventArgs) Handles txtLeftFolder.PreviewDrop
         Dim sFiles = CType(e.Data.GetData(DataFormats.FileDrop), Array)
+        ' Text or other data dropped here holds no file.
+        If sFiles Is Nothing OrElse sFiles.Length = 0 Then Exit Sub
         ' Only the first dropped item is used, and its path is taken as given.
         Me.txtLeftFolder.Text = sFiles.GetValue(0).ToString
         RefreshFileCount(0)
@@ -187,6 +189,7 @@ Public Class ctrlCameraFolder
     '----------------------------------------------------------------------------------------
     Private Sub txtRightFolder_PreviewDrop(sender As Object, e As DragEventArgs) Handles txtRightFolder.PreviewDrop
         Dim sFiles = CType(e.Data.GetData(DataFormats.FileDrop), Array)
+        If sFiles Is Nothing OrElse sFiles.Length = 0 Then Exit Sub
         Me.txtRightFolder.Text = sFiles.GetValue(0).ToString
         RefreshFileCount(1)
     End Sub

@@ -66,6 +66,7 @@ Public Class ctrlDigitisationPanel
 
                 ' Processing runs only when brightness is non-zero or histogram adjustment is on.
                 If BrightnessGain.Brightness <> 0 OrElse BrightnessGain.IsHistogramAdjustment Then
+                    CurrentImage.Dispose()
                     CurrentImage = clsImageProcessing.ProcessImages(_CurrentImage, BrightnessGain.IsHistogramAdjustment, BrightnessGain.Brightness)
                 End If
 
@@ -74,7 +75,8 @@ Public Class ctrlDigitisationPanel
                 ' The size is stored in source pixels, and UpdateZoom applies the zoom.
                 szImage.Width = value.Width
                 szImage.Height = value.Height
-                CurrentImage.Dispose()
+                ' Processing that failed gives Nothing.
+                If CurrentImage IsNot Nothing Then CurrentImage.Dispose()
             End If
             UpdateZoom()
         End Set

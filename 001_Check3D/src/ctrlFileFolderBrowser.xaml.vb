@@ -71,7 +71,8 @@ Public Class ctrlFileFolderBrowser
             Dim ofdFile As New Forms.OpenFileDialog
             ofdFile.Filter = "Valid video files|*." & _FileExtension
             ofdFile.FileName = System.IO.Path.GetFileName(CurrentFileFolder)
-            ofdFile.InitialDirectory = System.IO.Path.GetDirectoryName(CurrentFileFolder)
+            ' An empty path has no folder to start in.
+            If CurrentFileFolder <> "" Then ofdFile.InitialDirectory = System.IO.Path.GetDirectoryName(CurrentFileFolder)
             If ofdFile.ShowDialog = Forms.DialogResult.OK Then
                 bAborted = False
                 txtFileFolderPath.Text = ofdFile.FileName
@@ -301,6 +302,8 @@ Public Class ctrlFileFolderBrowser
             End If
 
         Else
+            If CurrentFileFolder = "" Then Exit Sub
+
             Dim ParentFolder As String = System.IO.Path.GetDirectoryName(CurrentFileFolder)
             If ParentFolder = "" Then Exit Sub
 

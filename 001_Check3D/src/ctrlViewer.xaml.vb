@@ -176,6 +176,8 @@ Partial Public Class ctrlViewer
    Private Sub txtFileFolderPath_PreviewDrop(ByVal sender As Object, ByVal e As System.Windows.DragEventArgs) Handles lblFile.PreviewDrop, imgMain.PreviewDrop
       Dim arrFiles As Array
       arrFiles = e.Data.GetData(DataFormats.FileDrop)
+      ' Text or other data dropped here holds no file.
+      If arrFiles Is Nothing OrElse arrFiles.Length = 0 Then Exit Sub
       ' Only the first dropped file is used.
       Dim sPath As String = arrFiles.GetValue(0).ToString
       imgMain.Source = Check3Dcore.clsImageUtilities.LoadBitmapImage(sPath)
@@ -184,6 +186,7 @@ Partial Public Class ctrlViewer
       If bmp Is Nothing Then Exit Sub
       szImage.Width = bmp.Width
       szImage.Height = bmp.Height
+      bmp.Dispose()
       ' Re-applies the current zoom so the canvas and image match the new photo's pixel size.
       Zoom = _Zoom
       ' The label covers the same grid row, so it is collapsed to let the image receive the mouse.

@@ -82,8 +82,9 @@ Public Class frmChangeOfReference
     End Sub
 
     Public Sub ZoomChange(ByVal Change As Single)
-        ' Both viewers always share one zoom value. Starting from 1.0, two zoom-ins give 1.5.
-        _Zoom += Change
+        ' Both viewers always share one zoom value, never below 0.25. Starting from 1.0, two
+        ' zoom-ins give 1.5.
+        _Zoom = Math.Max(0.25, _Zoom + Change)
         LeftViewer.Zoom = _Zoom
         RightViewer.Zoom = _Zoom
     End Sub

@@ -39,7 +39,7 @@ Partial Public Class clsCameraCalibrationParameters
         ReDim objectPointsForAllFrames(files.Count - 1)
         _NumberOfImagesWhereCornersFound = 0
 
-        ' RefineCalibration needs every frame without corners in the exclusion list, once.
+        ' Every frame without corners goes into the exclusion list, once.
         Dim excluded As New List(Of Integer)
         If indicesToExclude IsNot Nothing Then excluded.AddRange(indicesToExclude)
 

@@ -150,12 +150,12 @@ Partial Public Class clsCameraCalibrationParameters
             Dim ObjectAsXML As New clsCameraCalibrationParameters
 
             Try
-                Dim FileStream As New FileStream(filename, FileMode.Open)
-                ' DTDs are prohibited and no resolver is set, so the file cannot pull in external
-                ' entities.
-                Dim reader As XmlReader = XmlReader.Create(FileStream, New XmlReaderSettings With {.DtdProcessing = DtdProcessing.Prohibit, .XmlResolver = Nothing})
-                ObjectAsXML = CType(serialize.Deserialize(reader), clsCameraCalibrationParameters)
-                FileStream.Close()
+                Using FileStream As New FileStream(filename, FileMode.Open, FileAccess.Read)
+                    ' DTDs are prohibited and no resolver is set, so the file cannot pull in external
+                    ' entities.
+                    Dim reader As XmlReader = XmlReader.Create(FileStream, New XmlReaderSettings With {.DtdProcessing = DtdProcessing.Prohibit, .XmlResolver = Nothing})
+                    ObjectAsXML = CType(serialize.Deserialize(reader), clsCameraCalibrationParameters)
+                End Using
             Catch ex As Exception
                 MsgBox(ex.Message)
                 Return Nothing
@@ -189,13 +189,14 @@ Partial Public Class clsCameraCalibrationParameters
         If indicesToExclude Is Nothing Then ' if not excluding any frames, create an empty list of exclsuion indices
             indicesToExclude = New List(Of Integer)
         End If
+        ' Frames where no board was found can't be calibrated, so they are always left out.
+        indicesToExclude = indicesToExclude.Union(Enumerable.Range(0, FrameCount).Where(Function(i) ExtractedCorners(i) Is Nothing)).ToList()
 
         'create new temporary lists from original lists ...
 
         Dim ptCountTempObjectPointsForAllFrames(FrameCount - indicesToExclude.Count - 1)() As MCvPoint3D32f
-        ' Both arrays hold one slot per kept frame, so every excluded index must be a distinct,
-        ' valid frame index. A duplicate or out-of-range index makes the arrays too short for the
-        ' copy below.
+        ' Both arrays hold one slot per kept frame, so every excluded index must be a valid frame
+        ' index. An out-of-range index makes the arrays too short for the copy below.
         Dim ptCountTempListOfPointsForAllFrames(FrameCount - indicesToExclude.Count - 1)() As System.Drawing.PointF
 
         'transfer data into temp lists
@@ -218,6 +219,8 @@ Partial Public Class clsCameraCalibrationParameters
         Dim PointCount As Integer = (Me.SquareCount.Width - 1) * (Me.SquareCount.Height - 1)
 
         Me.IntrinsicParams = CalibrateIntrinsic(ptCountTempListOfPointsForAllFrames, ptCountTempObjectPointsForAllFrames, PointCount, Me.Extrinsics, IsFixPrincipalPoint, IsCalculateRadialDistortion, IsCalculateTangentialDistortion)
+        ' A failed calibration gives no results.
+        If Me.IntrinsicParams Is Nothing Then Return Nothing
 
         ' j walks the packed per-frame results from CalibrateIntrinsic while i walks all frames.
         ' So files(i) and Me(i) use the original index and ProjErrorsRMS(j) the packed one.
@@ -312,11 +315,13 @@ Partial Public Class clsCameraCalibrationParameters
 
         Dim t As New Stopwatch
         t.Start()
-        Dim img As New Image(Of Rgb, Byte)(BitmapInput)
+        Using img As New Image(Of Rgb, Byte)(BitmapInput)
 
-        Dim imgUndistorted As Image(Of Rgb, Byte) = IntrinsicParams.Undistort(img)
+            Using imgUndistorted As Image(Of Rgb, Byte) = IntrinsicParams.Undistort(img)
 
-        Return imgUndistorted.ToBitmap()
+                Return imgUndistorted.ToBitmap()
+            End Using
+        End Using
     End Function
 
     ''' <summary>
@@ -378,9 +383,9 @@ Partial Public Class clsCameraCalibrationParameters
                 xStep = -1
         End Select
 
-        ' Sized for xStop + 1 points. For an even size both directions fill it exactly: width 640
-        ' scans 0..320 or 640..320, 321 points each.
-        Dim imgPt(xStop) As System.Drawing.PointF, j As Integer
+        ' Sized for the points scanned: width 640 scans 0..320 or 640..320, 321 points each, and
+        ' width 641 scans 641..320, 322 points.
+        Dim imgPt(Math.Abs(xStart - xStop)) As System.Drawing.PointF, j As Integer
         j = -1
         For xi As Integer = xStart To xStop Step xStep
             j += 1
@@ -481,11 +486,12 @@ Partial Public Class clsCameraCalibrationParameters
         Next
 
         flags = clsEMGUutilites.SpecifyFlags(IsFixPrincipalPoint, IsCalculateRadialDistortion, IsCalculateTangentialDistortion, Nothing)
-        ' A failure is only reported, and execution continues with the unfitted intrins.
+        ' A failure is reported and gives Nothing.
         Try
             Me.projError = CameraCalibration.CalibrateCamera(objectPoints, imagePoints, New System.Drawing.Size(Me.ImageSize.Width, Me.ImageSize.Height), intrins, flags, extrinsics)
         Catch ex As Exception
             MsgBox(ex.Message)
+            Return Nothing
         End Try
 
 
@@ -648,9 +654,9 @@ Partial Public Class clsCameraCalibrationParameters
         Try
             ' FileMode.Create truncates an existing file. The prompt above is the only guard
             ' unless OverwriteExistingFile is set.
-            Dim FileStream As New FileStream(filename, FileMode.Create)
-            serialize.Serialize(FileStream, Me)
-            FileStream.Close()
+            Using FileStream As New FileStream(filename, FileMode.Create)
+                serialize.Serialize(FileStream, Me)
+            End Using
         Catch ex As Exception
             MsgBox(ex.Message)
             Return False
@@ -668,11 +674,11 @@ Partial Public Class clsCameraCalibrationParameters
     ''' </summary>
     Private Shared Function GetCamParams(ByVal fname As String) As clsCameraCalibrationParameters
         Dim c As New clsCameraCalibrationParameters
-        Dim fs As New FileStream(fname, FileMode.Open)
-        Dim reader As XmlReader = XmlReader.Create(fs, New XmlReaderSettings With {.DtdProcessing = DtdProcessing.Prohibit, .XmlResolver = Nothing})
+        Using fs As New FileStream(fname, FileMode.Open, FileAccess.Read)
+            Dim reader As XmlReader = XmlReader.Create(fs, New XmlReaderSettings With {.DtdProcessing = DtdProcessing.Prohibit, .XmlResolver = Nothing})
 
-        c = CType(serialize.Deserialize(reader), clsCameraCalibrationParameters)
-        fs.Close()
+            c = CType(serialize.Deserialize(reader), clsCameraCalibrationParameters)
+        End Using
         Return c
     End Function
 
@@ -796,7 +802,7 @@ Partial Public Class clsCameraCalibrationParameters
             For Each FileName As String In files.ToList
                 ' Files with an .xml extension, such as a saved calibration, are removed before
                 ' the image checks.
-                If System.IO.Path.GetExtension(FileName) = ".xml" Then
+                If System.IO.Path.GetExtension(FileName).ToLower = ".xml" Then
                     files.Remove(FileName)
                 End If
             Next

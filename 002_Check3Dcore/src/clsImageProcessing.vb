@@ -31,7 +31,8 @@ Public Class clsImageProcessing
 
 
         Catch ex As Exception
-
+            ' The error is shown and Nothing is returned, as LoadImageSourceFromBitmap does.
+            MsgBox(ex.Message)
         End Try
 
 

@@ -16,8 +16,8 @@ Public Class clsImageUtilities
         lValidFileFormat.Add(".jpeg")
         lValidFileFormat.Add(".bmp")
 
-        ' The match is case sensitive, so ".JPG" or ".Bmp" returns False.
-        If lValidFileFormat.IndexOf(Path.GetExtension(filename)) = -1 Then
+        ' The match ignores case, so ".JPG" or ".Bmp" is valid too.
+        If lValidFileFormat.IndexOf(Path.GetExtension(filename).ToLower) = -1 Then
             Return False
         Else
             Return True
@@ -30,11 +30,9 @@ Public Class clsImageUtilities
         'as opencv returns a bitmap, do ascells
 
         If File.Exists(filename) Then
-            Dim fs As New FileStream(filename, FileMode.Open)
-            Dim bmp As Bitmap = Bitmap.FromStream(fs)
-            fs.Close()
-
-            Return bmp
+            ' Opened for reading alone, and read into memory, since the bitmap needs its stream for as
+            ' long as it lives.
+            Return LoadPhoto(File.ReadAllBytes(filename))
         Else
             Return Nothing
         End If
@@ -43,9 +41,9 @@ Public Class clsImageUtilities
     Public Shared Function LoadPhoto(ByVal bytes() As Byte) As Bitmap
         'as opencv returns a bitmap, do ascells
 
+        ' The stream stays open: the bitmap reads from it for as long as it lives.
         Dim ms As New MemoryStream(bytes)
         Dim bmp As Bitmap = Bitmap.FromStream(ms)
-        ms.Close()
 
         Return bmp
     End Function

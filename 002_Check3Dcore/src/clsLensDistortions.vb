@@ -17,15 +17,19 @@ Public Class clsLensDistortions
         ' With no parameters the function returns a default point (0, 0).
         If intrinsicParams Is Nothing Then Exit Function
 
-        ' This writes into the shared DistortionCoeffs, so zeroed terms stay zero for later calls.
+        ' Terms are zeroed in a copy, so the calibration's own coefficients stay as they are.
         ' Rows 0-1 are radial, 2-3 tangential.
+        Dim params As New Emgu.CV.IntrinsicCameraParameters With {.IntrinsicMatrix = intrinsicParams.IntrinsicMatrix}
+        For i As Integer = 0 To 4
+            params.DistortionCoeffs.Data(i, 0) = intrinsicParams.DistortionCoeffs.Data(i, 0)
+        Next
         If Not IsCalculateRadial Then
-            intrinsicParams.DistortionCoeffs.Data(0, 0) = 0.0
-            intrinsicParams.DistortionCoeffs.Data(1, 0) = 0.0
+            params.DistortionCoeffs.Data(0, 0) = 0.0
+            params.DistortionCoeffs.Data(1, 0) = 0.0
         End If
         If Not IsCalculateTangential Then
-            intrinsicParams.DistortionCoeffs.Data(2, 0) = 0.0
-            intrinsicParams.DistortionCoeffs.Data(3, 0) = 0.0
+            params.DistortionCoeffs.Data(2, 0) = 0.0
+            params.DistortionCoeffs.Data(3, 0) = 0.0
         End If
 
         Dim points() As PointF = {New PointF With {.X = CSng(DistortedPoint.X), .Y = CSng(DistortedPoint.Y)}}
@@ -33,7 +37,7 @@ Public Class clsLensDistortions
         Dim UndistortedPoints() As PointF
         ' With no rectification or projection matrix, Undistort returns normalized coordinates,
         ' not pixels.
-        UndistortedPoints = intrinsicParams.Undistort(points, Nothing, Nothing)
+        UndistortedPoints = params.Undistort(points, Nothing, Nothing)
 
         Dim pt As New Windows.Point
         ' Back to pixels: normalized 0.1 with fc 800 and cc 320 gives 400.

@@ -61,8 +61,10 @@ Class frmCalibrateCamera
     End Sub
 
     Private Sub PointViewerUpdate()
-        If chkRectifyImage.IsChecked Then
-            ' Rectifying needs cal, which exists only after the first calibration.
+        ' A failed calibration leaves no list, and an empty folder no entries.
+        If ReprojErrors Is Nothing OrElse CurrentImageIndex >= ReprojErrors.Count Then Exit Sub
+        ' Rectifying needs cal, which exists only after the first calibration.
+        If chkRectifyImage.IsChecked AndAlso cal IsNot Nothing Then
             Dim bmp = clsImageUtilities.LoadPhoto(ReprojErrors(CurrentImageIndex).Filename)
             bmp = cal.UnDistortImage(bmp)
             PointViewer(PointViewer.RenderSize) = clsImageUtilities.LoadImageSourceFromBitmap(bmp)
@@ -148,6 +150,10 @@ Class frmCalibrateCamera
 
         If BoardDetails.SquareSize Is Nothing OrElse BoardDetails.NumberOfSquares Is Nothing Then
             MsgBox("Invalid square size or count", , "Error")
+            Exit Sub
+        End If
+        If files.Count = 0 Then
+            MsgBox("No valid images.", , "Error")
             Exit Sub
         End If
 

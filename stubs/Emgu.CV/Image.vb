@@ -8,6 +8,7 @@ Imports OpenCvSharp
 ''' 8-bit image with one channel (Gray) or three, kept blue, green, red as a Bitmap keeps them.
 ''' </summary>
 Public Class Image(Of TColor As {Structure, IColor}, TDepth As Structure)
+    Implements IDisposable
 
     Friend ReadOnly Mat As Mat
 
@@ -61,6 +62,11 @@ Public Class Image(Of TColor As {Structure, IColor}, TDepth As Structure)
         Cv2.Add(Mat, scalar, result)
         Return New Image(Of TColor, TDepth)(result)
     End Function
+
+    ''' <summary>Frees the image's native memory.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Mat.Dispose()
+    End Sub
 
     Public ReadOnly Property Bitmap As Bitmap
         Get

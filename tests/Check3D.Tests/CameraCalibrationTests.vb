@@ -23,7 +23,11 @@ Public Class CameraCalibrationTests
         Next
 
         Dim cal As New clsCameraCalibrationParameters(30, 8)
-        Dim results = cal.RunInitialCalibrationWithFilelist(files, False, False, False, 0, Nothing)
+        Dim results As List(Of clsReprojErrors)
+        ' A photo that another program has open for reading still loads.
+        Using viewer As New FileStream(files(1), FileMode.Open, FileAccess.Read, FileShare.Read)
+            results = cal.RunInitialCalibrationWithFilelist(files, False, False, False, 0, Nothing)
+        End Using
 
         Assert.Equal(files.Count, results.Count)
         Assert.False(results(2).IsCornersFound)
@@ -41,6 +45,12 @@ Public Class CameraCalibrationTests
         Assert.Null(refined(0).ProjError)
         Assert.False(refined(1).IsExcluded)
         Assert.InRange(cal.fc.X, 818, 822)
+        ' A list without the photo that has no board leaves it out all the same.
+        refined = cal.RefineCalibration(False, False, False, New List(Of Integer) From {0})
+        Assert.True(refined(2).IsExcluded)
+        Assert.InRange(cal.fc.X, 818, 822)
+        ' Cameras often write upper-case extensions.
+        Assert.True(clsImageUtilities.IsValidFileformat("IMG_0001.JPG"))
     End Sub
 
     <Fact>
@@ -100,6 +110,9 @@ Public Class CameraCalibrationTests
         Assert.InRange(atCentre, 0, 0.01)
         Assert.True(halfway > 1)
         Assert.True(atCorner > halfway)
+        ' Leaving the radial terms out once does not change later calls.
+        Assert.InRange(lens.CalculateDistortion(New System.Windows.Point(480, 360), False, True), 0, 0.01)
+        Assert.Equal(halfway, lens.CalculateDistortion(New System.Windows.Point(480, 360), True, True))
     End Sub
 
 End Class

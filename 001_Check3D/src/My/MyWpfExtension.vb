@@ -51,7 +51,7 @@ Namespace My
         Friend NotInheritable Class MyWindows
 
             ''' <summary>
-            ''' Per-thread table of the window types that Create__Instance__ has started to build.
+            ''' Per-thread table of the window types that Create__Instance__ is building.
             ''' </summary>
             <Global.System.ThreadStatic()> _
             Private Shared s_WindowBeingCreated As Global.System.Collections.Hashtable
@@ -69,7 +69,13 @@ Namespace My
                         s_WindowBeingCreated = New Global.System.Collections.Hashtable()
                     End If
                     s_WindowBeingCreated.Add(GetType(T), Nothing)
-                    Return New T()
+                    Try
+                        Return New T()
+                    Finally
+                        ' Once built, the type may be created again, e.g. after its property is set
+                        ' to Nothing.
+                        s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 Else
                     ' An existing instance is returned as is, and only Nothing triggers creation.
                     Return Instance
