@@ -61,11 +61,11 @@ Public Class ctrlAnalysisInfo
         If CameraSide = clsAnalysisInfo.CAMERA_SIDE.Left Then
             ' Frames are zero-based: 100 images give slider positions 0 to 99.
             Me.sldFrame.Maximum = Me.LeftCamera.ImageCount - 1
-            Dim TotalTrialCount As Integer
-            Dim CurrentTrialNumber As Integer
-            LeftCamera.RefreshTrialCountAndTrialIndex(TotalTrialCount, CurrentTrialNumber)
+            Dim CurrentTrialIndex As Integer
+            Dim TrialCount As Integer
+            LeftCamera.RefreshTrialCountAndTrialIndex(CurrentTrialIndex, TrialCount)
 
-            Me.TrialControl.UpdateMe(TotalTrialCount, CurrentTrialNumber)
+            Me.TrialControl.UpdateMe(CurrentTrialIndex, TrialCount)
         End If
 
         ' Indexes FileFolderBrowsers by CameraSide, so Left must map to 0 and Right to 1.
