@@ -22,32 +22,32 @@ Partial Class ctrlProjErrors
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.zedVelocity = New ZedGraph.ZedGraphControl()
+        Me.zedMain = New ZedGraph.ZedGraphControl()
         Me.SuspendLayout()
         '
-        'zedVelocity
+        'zedMain
         '
-        Me.zedVelocity.Location = New System.Drawing.Point(0, 0)
-        Me.zedVelocity.Name = "zedVelocity"
-        Me.zedVelocity.ScrollGrace = 0.0R
-        Me.zedVelocity.ScrollMaxX = 0.0R
-        Me.zedVelocity.ScrollMaxY = 0.0R
-        Me.zedVelocity.ScrollMaxY2 = 0.0R
-        Me.zedVelocity.ScrollMinX = 0.0R
-        Me.zedVelocity.ScrollMinY = 0.0R
-        Me.zedVelocity.ScrollMinY2 = 0.0R
-        Me.zedVelocity.Size = New System.Drawing.Size(405, 405)
-        Me.zedVelocity.TabIndex = 0
+        Me.zedMain.Location = New System.Drawing.Point(0, 0)
+        Me.zedMain.Name = "zedMain"
+        Me.zedMain.ScrollGrace = 0.0R
+        Me.zedMain.ScrollMaxX = 0.0R
+        Me.zedMain.ScrollMaxY = 0.0R
+        Me.zedMain.ScrollMaxY2 = 0.0R
+        Me.zedMain.ScrollMinX = 0.0R
+        Me.zedMain.ScrollMinY = 0.0R
+        Me.zedMain.ScrollMinY2 = 0.0R
+        Me.zedMain.Size = New System.Drawing.Size(405, 405)
+        Me.zedMain.TabIndex = 0
         '
         'ctrlProjErrors
         '
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
-        Me.Controls.Add(Me.zedVelocity)
+        Me.Controls.Add(Me.zedMain)
         Me.Name = "ctrlProjErrors"
         Me.Size = New System.Drawing.Size(405, 405)
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents zedVelocity As ZedGraph.ZedGraphControl
+    Friend WithEvents zedMain As ZedGraph.ZedGraphControl
 
 End Class

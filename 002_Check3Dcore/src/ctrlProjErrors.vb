@@ -9,11 +9,11 @@ Public Class ctrlProjErrors
     ''' </summary>
     ''' <remarks></remarks>
     Public Sub Reset()
-        With zedVelocity
+        With zedMain
             ' Fonts keep one size when the control is resized.
-            zedVelocity.GraphPane.IsFontsScaled = False
+            zedMain.GraphPane.IsFontsScaled = False
             'reset plot
-            With zedVelocity.GraphPane
+            With zedMain.GraphPane
                 'defines x axis
                 .XAxis.Scale.MinAuto = False
                 .XAxis.Scale.MaxAuto = False
@@ -65,7 +65,7 @@ Public Class ctrlProjErrors
                                        rand.Next(0, 255)))
         Next
 
-        With zedVelocity
+        With zedMain
             .IsShowPointValues = True
 
             Dim myPointPairList(xy.Count) As ZedGraph.PointPairList
@@ -107,9 +107,9 @@ Public Class ctrlProjErrors
     ''' Hovering over a point shows its series label as the pane title, which is the only place
     ''' labels show with the legend hidden.
     ''' </summary>
-    Private Function zedVelocity_PointValueEvent(ByVal sender As ZedGraph.ZedGraphControl, ByVal pane As ZedGraph.GraphPane, ByVal curve As ZedGraph.CurveItem, ByVal iPt As Integer) As String Handles zedVelocity.PointValueEvent
-        zedVelocity.GraphPane.Title.Text = curve.Label.Text
-        zedVelocity.Invalidate()
+    Private Function zedMain_PointValueEvent(ByVal sender As ZedGraph.ZedGraphControl, ByVal pane As ZedGraph.GraphPane, ByVal curve As ZedGraph.CurveItem, ByVal iPt As Integer) As String Handles zedMain.PointValueEvent
+        zedMain.GraphPane.Title.Text = curve.Label.Text
+        zedMain.Invalidate()
 
         Return Nothing
     End Function

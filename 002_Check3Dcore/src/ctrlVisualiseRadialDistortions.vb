@@ -107,7 +107,7 @@ Public Class ctrlVisualiseRadialDistortions
     ''' Hovering over a point shows its series label as the pane title, which is the only place
     ''' labels show with the legend hidden.
     ''' </summary>
-    Private Function zedVelocity_PointValueEvent(ByVal sender As ZedGraph.ZedGraphControl, ByVal pane As ZedGraph.GraphPane, ByVal curve As ZedGraph.CurveItem, ByVal iPt As Integer) As String Handles zedMain.PointValueEvent
+    Private Function zedMain_PointValueEvent(ByVal sender As ZedGraph.ZedGraphControl, ByVal pane As ZedGraph.GraphPane, ByVal curve As ZedGraph.CurveItem, ByVal iPt As Integer) As String Handles zedMain.PointValueEvent
         zedMain.GraphPane.Title.Text = curve.Label.Text
         zedMain.Invalidate()
 
