@@ -324,7 +324,7 @@ Partial Public Class MainWindow
 
 #End Region
 
-    Private Sub cmd_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles cmd.Click
+    Private Sub cmdAccuracyCheck_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles cmdAccuracyCheck.Click
 
         If CalibrationLibrary.CurrentCalibration Is Nothing Then
             Exit Sub

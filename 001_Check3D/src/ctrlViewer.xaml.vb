@@ -166,14 +166,14 @@ Partial Public Class ctrlViewer
    ''' <summary>
    ''' Accept files dragged onto the control
    ''' </summary>
-   Private Sub txtFileFolderPath_PreviewDragEnter(ByVal sender As Object, ByVal e As System.Windows.DragEventArgs) Handles lblFile.PreviewDragEnter
+   Private Sub lblFile_PreviewDragEnter(ByVal sender As Object, ByVal e As System.Windows.DragEventArgs) Handles lblFile.PreviewDragEnter
 
       e.Handled = True
    End Sub
-   Private Sub txtFileFolderPath_PreviewDragOver(ByVal sender As Object, ByVal e As System.Windows.DragEventArgs) Handles lblFile.PreviewDragOver
+   Private Sub lblFile_PreviewDragOver(ByVal sender As Object, ByVal e As System.Windows.DragEventArgs) Handles lblFile.PreviewDragOver
       e.Handled = True
    End Sub
-   Private Sub txtFileFolderPath_PreviewDrop(ByVal sender As Object, ByVal e As System.Windows.DragEventArgs) Handles lblFile.PreviewDrop, imgMain.PreviewDrop
+   Private Sub lblFile_PreviewDrop(ByVal sender As Object, ByVal e As System.Windows.DragEventArgs) Handles lblFile.PreviewDrop, imgMain.PreviewDrop
       Dim arrFiles As Array
       arrFiles = e.Data.GetData(DataFormats.FileDrop)
       ' Text or other data dropped here holds no file.

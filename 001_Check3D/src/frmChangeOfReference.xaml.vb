@@ -91,7 +91,7 @@ Public Class frmChangeOfReference
 
 #End Region
 
-    Private Sub ctrlDigitisationPanel_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Input.KeyEventArgs) Handles Me.KeyDown
+    Private Sub frmChangeOfReference_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Input.KeyEventArgs) Handles Me.KeyDown
         Dim Change As Single = 0.0
         ' A grows the marker size by one step and Z shrinks it. Other keys leave the size
         ' unchanged.
