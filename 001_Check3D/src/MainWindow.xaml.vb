@@ -348,10 +348,10 @@ Partial Public Class MainWindow
             Exit Sub
         End If
 
-        Dim sd As New clsAccuracyCheckerboard(28.2, 5, CalibrationLibrary.CurrentCalibration, lstL, lstR)
-        sd.RunExtractionProcess()
+        Dim accuracyCheck As New clsAccuracyCheckerboard(28.2, 5, CalibrationLibrary.CurrentCalibration, lstL, lstR)
+        accuracyCheck.RunExtractionProcess()
         Dim dlg As New Microsoft.Win32.SaveFileDialog With {.Title = "Save location", .Filter = "CSV files (*.csv)|*.csv"}
-        If dlg.ShowDialog() Then sd.Reconstruct(dlg.FileName)
+        If dlg.ShowDialog() Then accuracyCheck.Reconstruct(dlg.FileName)
 
 
     End Sub

@@ -109,17 +109,17 @@ Public Class clsAccuracyCheckerboard
         Get
             ' Uses the same unit as SquareSize. For example, SquareCount 10 and SquareSize 0.025
             ' give 8 * 0.025 = 0.2, and the diagonal is Sqrt(2 * 0.04), about 0.283.
-            Dim squareSizeInMeters As Single = (SquareCount - 2) * SquareSize
-            Dim squareSizeDiagonalInMeters As Single = Math.Sqrt(2 * squareSizeInMeters ^ 2)
+            Dim squareSide As Single = (SquareCount - 2) * SquareSize
+            Dim squareDiagonal As Single = Math.Sqrt(2 * squareSide ^ 2)
             Dim combinations As New List(Of IndexCombination)
             ' Indices 0 to 3 must run in order around a square: four sides, then the two diagonals
             ' 0-2 and 1-3.
-            combinations.Add(New IndexCombination(0, 1, squareSizeInMeters))
-            combinations.Add(New IndexCombination(1, 2, squareSizeInMeters))
-            combinations.Add(New IndexCombination(2, 3, squareSizeInMeters))
-            combinations.Add(New IndexCombination(3, 0, squareSizeInMeters))
-            combinations.Add(New IndexCombination(0, 2, squareSizeDiagonalInMeters))
-            combinations.Add(New IndexCombination(1, 3, squareSizeDiagonalInMeters))
+            combinations.Add(New IndexCombination(0, 1, squareSide))
+            combinations.Add(New IndexCombination(1, 2, squareSide))
+            combinations.Add(New IndexCombination(2, 3, squareSide))
+            combinations.Add(New IndexCombination(3, 0, squareSide))
+            combinations.Add(New IndexCombination(0, 2, squareDiagonal))
+            combinations.Add(New IndexCombination(1, 3, squareDiagonal))
             Return combinations
         End Get
     End Property

@@ -145,12 +145,12 @@ Done:
     End Sub
 
     Private Sub cmdImport_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles cmdImport.Click
-        Dim browseFolder As New System.Windows.Forms.OpenFileDialog
-        browseFolder.Filter = "Check3D calibration files|*.ck3d"
+        Dim browseFile As New System.Windows.Forms.OpenFileDialog
+        browseFile.Filter = "Check3D calibration files|*.ck3d"
 
-        browseFolder.InitialDirectory = My.Computer.FileSystem.SpecialDirectories.MyDocuments
-        If browseFolder.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
-            Dim inp As String = browseFolder.FileName
+        browseFile.InitialDirectory = My.Computer.FileSystem.SpecialDirectories.MyDocuments
+        If browseFile.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+            Dim inp As String = browseFile.FileName
             ' The file is loaded first so its target name in the library comes from its own
             ' content. A file that fails to load is silently ignored.
             Dim calib = clsStereoCalibration.LoadXML(inp)

@@ -107,7 +107,7 @@ Public Class ctrlMarkerConfigLibrary
         Dim IsSaved As Boolean = (frm.ShowDialog() = True)
         PopulateMe()
         If IsSaved Then
-            CurrentMarkerConfigUniqueID = frm.MarkerUniqueID
+            CurrentMarkerConfigUniqueID = frm.MarkerConfigUniqueID
         Else
             CurrentMarkerConfigUniqueID = PreviousID
         End If

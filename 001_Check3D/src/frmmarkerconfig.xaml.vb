@@ -2,14 +2,14 @@ Imports System.Windows
 Imports System.Windows.Controls
 
 Public Class frmMarkerConfig
-    Dim Marker As clsMarkerConfig
-    Public Sub New(_Marker As clsMarkerConfig)
+    Dim MarkerConfig As clsMarkerConfig
+    Public Sub New(_MarkerConfig As clsMarkerConfig)
         InitializeComponent()
-        If _Marker Is Nothing Then
-            Marker = New clsMarkerConfig
+        If _MarkerConfig Is Nothing Then
+            MarkerConfig = New clsMarkerConfig
         Else
             ' Edits go straight into the passed-in object; only OK writes it out with SaveXML.
-            Marker = _Marker
+            MarkerConfig = _MarkerConfig
             Refresh()
         End If
         MarkerDetails.PopulateMe()   ' fills out the "which colour is currently selected" box.
@@ -17,11 +17,11 @@ Public Class frmMarkerConfig
 
 
     Private Sub cmdAdd_Click(sender As Object, e As RoutedEventArgs) Handles cmdAdd.Click
-        Marker.AddNewMarker()
+        MarkerConfig.AddNewMarker()
         Refresh()
         ' Selecting the last row raises SelectionChanged, which shows the detail panel and loads
         ' that marker into it.
-        lstMarkers.SelectedIndex = Marker.MarkerCount - 1
+        lstMarkers.SelectedIndex = MarkerConfig.MarkerCount - 1
     End Sub
     Private Sub cmdDelete_Click(sender As Object, e As RoutedEventArgs) Handles cmdDelete.Click
         If lstMarkers.SelectedIndex = -1 Then
@@ -29,20 +29,20 @@ Public Class frmMarkerConfig
         End If
         ' List rows mirror Markers one to one, so the selected index is also the marker's
         ' position.
-        Marker.Markers.RemoveAt(lstMarkers.SelectedIndex)
+        MarkerConfig.Markers.RemoveAt(lstMarkers.SelectedIndex)
         Refresh()
     End Sub
     Public Sub Refresh()
 
-        If Marker Is Nothing OrElse Marker.listMarkerSummary Is Nothing Then
+        If MarkerConfig Is Nothing OrElse MarkerConfig.listMarkerSummary Is Nothing Then
             lstMarkers.ItemsSource = Nothing
         Else
             ' A new ItemsSource clears the selection, so after every Refresh SelectionChanged
             ' hides the detail panel until a row is picked again.
             Dim ListMarkers As New List(Of ListBoxItem)
-            For i = 0 To Marker.listMarkerSummary.Count - 1
+            For i = 0 To MarkerConfig.listMarkerSummary.Count - 1
                 Dim NewEntry As New ListBoxItem
-                NewEntry.Content = Marker.listMarkerSummary(i)
+                NewEntry.Content = MarkerConfig.listMarkerSummary(i)
                 ListMarkers.Add(NewEntry)
             Next
             lstMarkers.ItemsSource = ListMarkers
@@ -54,25 +54,25 @@ Public Class frmMarkerConfig
             MarkerDetails.Visibility = Visibility.Hidden
         Else
             MarkerDetails.Visibility = Visibility.Visible
-            MarkerDetails.CurrentMarker = Marker.Markers(lstMarkers.SelectedIndex)
+            MarkerDetails.CurrentMarker = MarkerConfig.Markers(lstMarkers.SelectedIndex)
         End If
     End Sub
     Private Sub MarkerDetails__SaveRequested() Handles MarkerDetails._SaveRequested
         ' Save marker pressed.
-        Marker.UpdateMarker(MarkerDetails.CurrentMarker)
+        MarkerConfig.UpdateMarker(MarkerDetails.CurrentMarker)
         Refresh()
     End Sub
 
     Private Sub cmdOK_Click(sender As Object, e As RoutedEventArgs) Handles cmdOK.Click
-        If Marker Is Nothing Then Exit Sub
-        Marker.SaveXML()
+        If MarkerConfig Is Nothing Then Exit Sub
+        MarkerConfig.SaveXML()
         ' Setting DialogResult closes the window when it was opened with ShowDialog.
         DialogResult = True
     End Sub
-    Public ReadOnly Property MarkerUniqueID As String
+    Public ReadOnly Property MarkerConfigUniqueID As String
         Get
-            If Marker IsNot Nothing Then
-                Return Marker.UniqueID
+            If MarkerConfig IsNot Nothing Then
+                Return MarkerConfig.UniqueID
             Else
                 Return Nothing
             End If
