@@ -144,9 +144,7 @@ Public Class clsAccuracyCheckerboard
         Using tw As StreamWriter = File.CreateText(outputFilename)
             ' This timestamp line comes before the CSV header, so readers must skip it.
             tw.WriteLine("Analysis created at " & Now.ToLongDateString & " " & Now.ToLongTimeString)
-            Dim str As String
-            str = "FrameIndex,X,Y,Z,X,Y,Z,Theoretical,Measured"
-            tw.WriteLine(str)
+            tw.WriteLine("FrameIndex,X,Y,Z,X,Y,Z,Theoretical,Measured")
 
             ' The frame count comes from slot 0; slot 1 must hold at least as many frames.
             Dim countImages = ExtractedCornersForEachImage(0).ExtractedCorners.Count
@@ -161,8 +159,7 @@ Public Class clsAccuracyCheckerboard
                         Dim measured As Single = DistanceBetweenTwoPoints(coordinates(combinations(combinationIndex).ind0), coordinates(combinations(combinationIndex).ind1))
                         ' Six empty fields fill the X,Y,Z columns, keeping nine fields to match the
                         ' header.
-                        Dim stringToWrite As String = imageIndex & ",,,,,,," & combinations(combinationIndex).distance & "," & measured
-                        tw.WriteLine(stringToWrite)
+                        tw.WriteLine(imageIndex & ",,,,,,," & combinations(combinationIndex).distance & "," & measured)
                     Next combinationIndex
                 End If
             Next imageIndex

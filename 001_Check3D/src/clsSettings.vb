@@ -39,7 +39,6 @@ Public Class clsSettings
     ''' Any failure, including a missing file, falls back to default settings.
     ''' </summary>
     Public Shared Sub LoadXML()
-        Dim rVal As New clsSettings
         Try
             Using fstream As New FileStream(Filename, FileMode.Open, FileAccess.Read)
                 mySettings = serialize.Deserialize(fstream)

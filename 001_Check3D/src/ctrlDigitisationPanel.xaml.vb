@@ -127,7 +127,7 @@ Public Class ctrlDigitisationPanel
             Dim c As Color = m.MarkerColor
 
             If _Annotations(i).MarkerType = clsMarkerConfig.MARKER_TYPE.circle Then
-                clsDrawingUtilities.DrawCircle(_Annotations(i).ptPixels, CDbl(iSizePixels), c, canvasMain, Zoom)
+                clsDrawingUtilities.DrawCircle(_Annotations(i).ptPixels, iSizePixels, c, canvasMain, Zoom)
             Else
                 ' Crosshair lines lie over the image and would catch the mouse, so they pass their
                 ' events to the image handlers.

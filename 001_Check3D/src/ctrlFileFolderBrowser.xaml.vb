@@ -136,14 +136,12 @@ Public Class ctrlFileFolderBrowser
                 If CineReader.sFilename = "" Then
                     Return Nothing
                 Else
-                    Dim bmpVideoImage As System.Drawing.Bitmap = CineReader.ExtractFrame(FrameNumber, 0)
-                    Return bmpVideoImage
+                    Return CineReader.ExtractFrame(FrameNumber, 0)
                 End If
 
             ElseIf _CurrentMode = IMAGE_MODE.Image Then
                 Try
-                    Dim bmpImages As System.Drawing.Bitmap = Check3Dcore.clsImageUtilities.LoadPhoto(Files(FrameNumber))
-                    Return bmpImages
+                    Return Check3Dcore.clsImageUtilities.LoadPhoto(Files(FrameNumber))
                 Catch ex As Exception
                 End Try
             End If

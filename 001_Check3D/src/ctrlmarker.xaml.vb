@@ -17,8 +17,7 @@ Public Class ctrlMarker
         Get
             ' Builds a fresh MARKER from whatever the fields show now, including edits not yet
             ' saved.
-            Dim Return_Marker As New clsMarkerConfig.MARKER(_ID, _Name, _Type, _Size(0), _Size(1), ColourSelection.ColorName)
-            Return Return_Marker
+            Return New clsMarkerConfig.MARKER(_ID, _Name, _Type, _Size(0), _Size(1), ColourSelection.ColorName)
         End Get
         Set(ByVal value As clsMarkerConfig.MARKER)
             _ID = value.ID

@@ -313,8 +313,6 @@ Partial Public Class clsCameraCalibrationParameters
     ''' <remarks></remarks>
     Public Function UnDistortImage(ByVal BitmapInput As Bitmap) As Bitmap
 
-        Dim t As New Stopwatch
-        t.Start()
         Using img As New Image(Of Rgb, Byte)(BitmapInput)
 
             Using imgUndistorted As Image(Of Rgb, Byte) = IntrinsicParams.Undistort(img)
@@ -842,8 +840,7 @@ Partial Public Class clsCameraCalibrationParameters
     ''' <returns>Extrinsic parameters for the camera</returns>
     ''' <remarks></remarks>
     Public Shared Function GetExtrinsicParams(ByVal ObjPoints() As MCvPoint3D32f, ByVal imagePoints As System.Drawing.PointF(), ByVal IntrinsicParams As IntrinsicCameraParameters) As ExtrinsicCameraParameters
-        Dim ExtrinsicCamParams As ExtrinsicCameraParameters = CameraCalibration.FindExtrinsicCameraParams2(ObjPoints, imagePoints, IntrinsicParams)
-        Return ExtrinsicCamParams
+        Return CameraCalibration.FindExtrinsicCameraParams2(ObjPoints, imagePoints, IntrinsicParams)
     End Function
 
     ''' <summary>

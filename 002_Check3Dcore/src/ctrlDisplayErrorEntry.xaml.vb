@@ -49,8 +49,7 @@ Partial Public Class ctrlDisplayErrorEntry
         ' Highlights images above twice the overall error, e.g. overall 0.4 gives 0.8, so 0.9 is
         ' shaded. A zero overall or a missing ProjError never highlights.
         If OverallProjectionErrorForAllImages <> 0 Then
-            Dim RMS = OverallProjectionErrorForAllImages * 2
-            If entry.ProjError > RMS Then
+            If entry.ProjError > OverallProjectionErrorForAllImages * 2 Then
 
                 Me.Background = New System.Windows.Media.SolidColorBrush(System.Windows.Media.Color.FromRgb(252, 226, 226))
             Else

@@ -93,7 +93,6 @@ Partial Public Class ctrlPointViewer
         txtBlock.Text = sText
         txtBlock.Foreground = New SolidColorBrush(Colors.Red)
         txtBlock.Arrange(New Rect())
-        Dim textLength As Double = txtBlock.ActualWidth
         X += 5 * curZoom
         Canvas.SetLeft(txtBlock, X)
         Canvas.SetTop(txtBlock, Y)

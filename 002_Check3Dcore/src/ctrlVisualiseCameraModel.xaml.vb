@@ -77,7 +77,6 @@ Public Class ctrlVisualiseCameraModel
 
         If _lens Is Nothing Then Exit Sub
 
-        Dim sxt As String
         Dim ptOnImage As New Point
         Dim ptOnCanvas As Point = e.GetPosition(cnvMain)
         ' Dividing by the zoom maps canvas positions back to image pixels, the space the
@@ -85,8 +84,7 @@ Public Class ctrlVisualiseCameraModel
         ptOnImage.X = ptOnCanvas.X / _Zoom
         ptOnImage.Y = ptOnCanvas.Y / _Zoom
 
-        sxt = "Distortion =" & Math.Round(_lens.CalculateDistortion(ptOnImage, True, True), 1) & " at (" & Math.Round(ptOnImage.X, 0) & "," & Math.Round(ptOnImage.Y, 0) & ")"
-        lblDistortion.Content = sxt
+        lblDistortion.Content = "Distortion =" & Math.Round(_lens.CalculateDistortion(ptOnImage, True, True), 1) & " at (" & Math.Round(ptOnImage.X, 0) & "," & Math.Round(ptOnImage.Y, 0) & ")"
 
     End Sub
 

@@ -75,11 +75,10 @@ Public Class ctrlVisualiseRadialDistortions
             .GraphPane.GraphObjList.Clear()
 
             For h = 0 To xy.Count - 1
-                Dim colCount As Integer = 0
                 myPointPairList(h) = New ZedGraph.PointPairList
 
                 If Not xy(h) Is Nothing Then
-                    For j As Integer = 0 To CInt(xy(h).Count - 1)
+                    For j As Integer = 0 To xy(h).Count - 1
                         myPointPairList(h).Add(xy(h)(j).X, xy(h)(j).Y)
                     Next
 
@@ -92,7 +91,6 @@ Public Class ctrlVisualiseRadialDistortions
                         myCurve.Line.Width = 0.0F
                         myCurve.Line.IsVisible = False
 
-                        colCount += 1
                         myPointPairList(h) = New ZedGraph.PointPairList
                     End If
                 End If
