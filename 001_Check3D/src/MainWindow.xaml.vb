@@ -111,7 +111,7 @@ Partial Public Class MainWindow
             Exit Sub
         End If
 
-        Dim myPair As New clsTrialPair(Me.CurrentTrials(0), Me.CurrentTrials(1), MarkerConfigLibrary.CurrentMarkerConfig, CalibrationLibrary.CurrentCalibration)
+        Dim myPair As New clsTrialPair(Me.CurrentTrials(clsAnalysisInfo.CAMERA_SIDE.Left), Me.CurrentTrials(clsAnalysisInfo.CAMERA_SIDE.Right), MarkerConfigLibrary.CurrentMarkerConfig, CalibrationLibrary.CurrentCalibration)
         If ExportMode = ctrlExportOptions.ExportMode.CSV Then
             Dim dlg As Microsoft.Win32.SaveFileDialog
             dlg = New Microsoft.Win32.SaveFileDialog()

@@ -153,9 +153,8 @@ Public Class clsAccuracyCheckerboard
                 Dim coordinates As List(Of POINT_3D) = StereoCalib.Return3DCoords(ExtractedCornersForEachImage(0).ExtractedCorners(imageIndex), ExtractedCornersForEachImage(1).ExtractedCorners(imageIndex))
                 ' Frames with no reconstruction are skipped, so FrameIndex values can have gaps.
                 If Not coordinates Is Nothing AndAlso coordinates.Count > 0 Then
-                    ' The bound 5 matches the six entries of IndexCombinations, and coordinates needs
-                    ' at least four points.
-                    For combinationIndex As Integer = 0 To 5
+                    ' coordinates needs at least four points.
+                    For combinationIndex As Integer = 0 To combinations.Count - 1
                         Dim measured As Single = DistanceBetweenTwoPoints(coordinates(combinations(combinationIndex).ind0), coordinates(combinations(combinationIndex).ind1))
                         ' Six empty fields fill the X,Y,Z columns, keeping nine fields to match the
                         ' header.

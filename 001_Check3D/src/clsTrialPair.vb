@@ -16,8 +16,8 @@ Public Class clsTrialPair
     Private StereoCalibration As clsStereoCalibration
 
     Public Sub New(LeftTrial As clsDigitisationSingleTrial, RightTrial As clsDigitisationSingleTrial, MarkerConfig As clsMarkerConfig, StereoCalibration As clsStereoCalibration)
-        Me.Trials(0) = LeftTrial
-        Me.Trials(1) = RightTrial
+        Me.Trials(clsAnalysisInfo.CAMERA_SIDE.Left) = LeftTrial
+        Me.Trials(clsAnalysisInfo.CAMERA_SIDE.Right) = RightTrial
         Me.MarkerConfig = MarkerConfig
         Me.StereoCalibration = StereoCalibration
     End Sub

@@ -149,8 +149,8 @@ Public Class ctrlAnalysisInfo
     Public ReadOnly Property FileFolderBrowsers() As ctrlFileFolderBrowser()
         Get
             Dim retArr(1) As ctrlFileFolderBrowser
-            retArr(0) = LeftCamera
-            retArr(1) = RightCamera
+            retArr(clsAnalysisInfo.CAMERA_SIDE.Left) = LeftCamera
+            retArr(clsAnalysisInfo.CAMERA_SIDE.Right) = RightCamera
             Return retArr
         End Get
     End Property
