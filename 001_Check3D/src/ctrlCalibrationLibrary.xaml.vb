@@ -66,11 +66,11 @@ Public Class ctrlCalibrationLibrary
 
             Dim bSuccess As Boolean = False
             'For both calibrations
-            Dim clsConfig As clsCalibrationConfig = CalibrationSetupDetails.CalibrationConfig
-            ' Index 0 is the left camera and 1 the right. clsConfig(j) is that camera's folder.
+            Dim CalibrationConfig As clsCalibrationConfig = CalibrationSetupDetails.CalibrationConfig
+            ' Index 0 is the left camera and 1 the right. CalibrationConfig(j) is that camera's folder.
             For j As Integer = 0 To 1
 
-                Dim calibrXmlPath As String = System.IO.Path.Combine(clsConfig(j), "calib.xml")
+                Dim calibrXmlPath As String = System.IO.Path.Combine(CalibrationConfig(j), "calib.xml")
                 Dim DoCalibrate As Boolean = True
                 If System.IO.File.Exists(calibrXmlPath) Then
 
@@ -86,7 +86,7 @@ Public Class ctrlCalibrationLibrary
                     End If
                 End If
                 If DoCalibrate Then
-                    Dim frmCal As New frmCalibrateCamera(clsConfig(j), j, clsConfig.SquareSize, clsConfig.SquareCount, True, CalibrationSetupDetails.FileExtension)
+                    Dim frmCal As New frmCalibrateCamera(CalibrationConfig(j), j, CalibrationConfig.SquareSize, CalibrationConfig.SquareCount, True, CalibrationSetupDetails.FileExtension)
 
                     frmCal.Owner = My.Application.MainWindow
 
@@ -105,7 +105,7 @@ Public Class ctrlCalibrationLibrary
             End If
 
 
-            frmCalStereo = New frmCalibrateStereo(clsConfig(0), clsConfig(1), CalibrationSetupDetails.FileExtension, True)
+            frmCalStereo = New frmCalibrateStereo(CalibrationConfig(0), CalibrationConfig(1), CalibrationSetupDetails.FileExtension, True)
 
             frmCalStereo.Owner = My.Application.MainWindow
 

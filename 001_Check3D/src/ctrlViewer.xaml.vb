@@ -131,9 +131,9 @@ Partial Public Class ctrlViewer
             ' The crosshair lines sit under the pointer and would otherwise take the mouse events
             ' meant for the image, so clicks and moves on them are forwarded to the image
             ' handlers.
-            Dim LinesNS As List(Of Shapes.Line) = Check3Dcore.clsDrawingUtilities.DrawCrosshairs(ptCursor, _MarkerSize, System.Windows.Media.Colors.Red, canvasMain, _Zoom)
+            Dim lstLine As List(Of Shapes.Line) = Check3Dcore.clsDrawingUtilities.DrawCrosshairs(ptCursor, _MarkerSize, System.Windows.Media.Colors.Red, canvasMain, _Zoom)
 
-            For Each line As Shapes.Line In LinesNS
+            For Each line As Shapes.Line In lstLine
                AddHandler line.PreviewMouseDown, AddressOf imgMain_PreviewMouseDown
                AddHandler line.PreviewMouseMove, AddressOf imgMain_PreviewMouseMove
             Next

@@ -64,9 +64,9 @@ Public Class ctrlVisualiseCameraModel
                                      cnvMain, _Zoom, 14, New Point(0, 0), System.Windows.Media.Colors.Red)
 
         ' This is the image centre in zero-based pixels. For example, 640x480 gives (319,239).
-        Dim ptPP As New System.Windows.Point(CameraCalibration.ImageSize.Width / 2 - 1, CameraCalibration.ImageSize.Height / 2 - 1)
+        Dim ptImageCentre As New System.Windows.Point(CameraCalibration.ImageSize.Width / 2 - 1, CameraCalibration.ImageSize.Height / 2 - 1)
 
-        clsDrawingUtilities.DrawCircle(ptPP, 10, System.Windows.Media.Colors.Red, _
+        clsDrawingUtilities.DrawCircle(ptImageCentre, 10, System.Windows.Media.Colors.Red, _
                                        cnvMain, _Zoom)
 
         ' Mouse moves do nothing until this is assigned.
